@@ -48,9 +48,10 @@ Public Class frmMain
         Dim a As Double
         Dim b As Double
 
+        Dim reader As StreamReader = Nothing
         Try
             ' CSVファイルを開く
-            Dim reader As StreamReader = File.OpenText(strFile)
+            reader = File.OpenText(strFile)
             Dim str As String
             str = reader.ReadLine()
             Dim row As Integer = 0
@@ -83,6 +84,7 @@ Public Class frmMain
             Return 1
 
         Catch ex As Exception
+            If reader IsNot Nothing Then reader.Close()
             Return 0
         End Try
 

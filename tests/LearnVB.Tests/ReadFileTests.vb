@@ -33,5 +33,9 @@ Public Class ReadFileTests
             Assert.Equal(0, Run())
             Assert.False(File.Exists(resultFile))
         Next
+        ' A line it cannot read leaves the file closed, free to be opened alone.
+        File.WriteAllLines(trainFile, {"2.5,1", "4.5"})
+        Assert.Equal(0, New frmMain().ReadFile())
+        File.Open(trainFile, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
     End Sub
 End Class
