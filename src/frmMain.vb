@@ -62,8 +62,8 @@ Public Class frmMain
                 ReDim Preserve x_data(row), y_data(row)
                 ' The first field is y and the second is x; a line with fewer than two fields
                 ' throws, so the function returns 0.
-                y_data(row) = CDbl(buf(0))
-                x_data(row) = CDbl(buf(1))
+                y_data(row) = Double.Parse(buf(0), Globalization.CultureInfo.InvariantCulture)
+                x_data(row) = Double.Parse(buf(1), Globalization.CultureInfo.InvariantCulture)
                 row += 1
 
                 str = reader.ReadLine()
@@ -77,7 +77,7 @@ Public Class frmMain
             ' 結果の書き込み
             Dim fileResult As StreamWriter = File.CreateText(strFileResult)
             ' Three decimals, e.g. slope 2 and intercept 0.5 give "2.000,0.500".
-            Dim str1 As String = a.ToString("F3") + "," + b.ToString("F3")
+            Dim str1 As String = a.ToString("F3", Globalization.CultureInfo.InvariantCulture) + "," + b.ToString("F3", Globalization.CultureInfo.InvariantCulture)
             fileResult.WriteLine(str1)
             fileResult.Close()
 

@@ -7,10 +7,12 @@ Public Class ReadFileTests
     Private ReadOnly resultFile As String = Path.Combine(Path.GetTempPath(), "_result.csv")
 
     ' Starts LearnVB.exe with mono as its users do, after clearing the last result.
-    Private Function Run() As Integer
+    Private Function Run(Optional lang As String = "C") As Integer
         File.Delete(resultFile)
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LearnVB.exe")
-        Using p As Process = Process.Start(New ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False})
+        Dim info As New ProcessStartInfo("mono", """" & exe & """") With {.UseShellExecute = False}
+        info.EnvironmentVariables("LC_ALL") = lang
+        Using p As Process = Process.Start(info)
             p.WaitForExit()
             Return p.ExitCode
         End Using
@@ -20,6 +22,9 @@ Public Class ReadFileTests
     Public Sub FitsTheLineAndWritesSlopeAndIntercept()
         File.WriteAllLines(trainFile, {"2.5,1", "4.5,2", "6.5,3", "10.5,5"})
         Assert.Equal(1, Run())
+        Assert.Equal("2.000,0.500", File.ReadAllText(resultFile).Trim())
+        ' A culture with a decimal comma reads and writes the file the same way.
+        Assert.Equal(1, Run("de_DE.UTF-8"))
         Assert.Equal("2.000,0.500", File.ReadAllText(resultFile).Trim())
     End Sub
 
